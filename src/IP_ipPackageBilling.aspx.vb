@@ -67,6 +67,72 @@ Partial Public Class IP_IpPackageBilling
     Protected WithEvents BillTotSur As HtmlGenericControl
     Protected WithEvents BillMainSur As HtmlGenericControl
 
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
+        _genFun = New GenFunction
+    End Sub
+
+    Protected Sub btnGetPatient_Click(sender As Object, e As EventArgs)
+        Try
+            If Not CheckBlockPatient(txtPatientID.Value) Then Exit Sub
+            Dim dischargeBillBLL = New IpDischargeBillBLL()
+            Dim Admission As DataTable = dischargeBillBLL.GetPatientAdmission(txtPatientID.Value)
+            If Admission.Rows.Count = 0 Then
+                setalert("No admission found for this patient ID")
+                Exit Sub
+            End If
+            Dim Row As DataRow = Admission.Rows(0)
+            txtSalutation.Value = Row("salutation").ToString
+            txtName.Value = Row("name").ToString
+            txtAddress1.Value = Row("address1").ToString
+            txtAddress2.Value = Row("address2").ToString
+            txtAddress3.Value = Row("address3").ToString
+            txtAddress4.Value = Row("address4").ToString
+            txtAge.Value = Row("age").ToString
+            txtBed.Value = Row("bed").ToString
+            txtDocAdmitted.Value = Row("docadmitted").ToString
+            txtRoomCategory.Value = Row("roomcategory").ToString
+            txtAdmissionDate.Value = Row("admitdt").ToString
+            hidInsslno.Value = Row("insslno").ToString
+            hidCopaybased.Value = Row("copaybased").ToString
+            hidIpno.Value = Row("ipno").ToString
+            txtIpno.Value = Row("ipno").ToString
+            Me.BindPackage()
+        Catch ex As Exception
+            _genFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
+    End Sub
+
+    Public Sub BindPackage()
+        Dim dischargeBillBLL = New IpDischargeBillBLL()
+        rptPackage.DataSource = dischargeBillBLL.GetAppliedPackages(hidIpno.Value)
+        rptPackage.DataBind()
+    End Sub
+
+    Public Sub LoadTransactionData(ByVal detcode As String)
+        Dim dischargeBillBLL = New IpDischargeBillBLL()
+        Dim Items As DataTable = dischargeBillBLL.GetPackageBillItems(hidIpno.Value, detcode, hidPkcode.Value)
+        Dim Total As Double = BindSection(Items, "ROM", rptRomDetl, BillMainRom, BillTotRom) +
+            BindSection(Items, "SVC", rptSvcDetl, BillMainSvc, BillTotSvc) +
+            BindSection(Items, "VST", rptVstDetl, BillMainVst, BillTotVst) +
+            BindSection(Items, "BIL", rptBillDetl, BillMainBill, BillTotBill) +
+            BindSection(Items, "PHB", rptPhbDetl, BillMainPhb, BillTotPhb) +
+            BindSection(Items, "SUR", rptSurDetl, BillMainSur, BillTotSur)
+        hidTotAmount.Value = Total.ToString()
+    End Sub
+
+    'Binds one section's items and shows it with its total.
+    Private Function BindSection(ByVal Items As DataTable, ByVal Transtype As String, ByVal rpt As Repeater, ByVal BillMain As HtmlGenericControl, ByVal BillTot As HtmlGenericControl) As Double
+        Dim Filter As String = "transtype = '" + Transtype + "'"
+        rpt.DataSource = New DataView(Items, Filter, "", DataViewRowState.CurrentRows)
+        rpt.DataBind()
+        Dim Sum As Object = Items.Compute("SUM(amount)", Filter)
+        Dim SectionTotal As Double = If(IsDBNull(Sum), 0, CDbl(Sum))
+        BillTot.InnerText = "Total : " + FormatNumber(SectionTotal, 2)
+        BillMain.Style("display") = "block"
+        BillTot.Style("display") = "block"
+        Return SectionTotal
+    End Function
+
     Private Function CheckBlockPatient(ByVal PatientNo As String) As Boolean
 
         Dim MRDPatientLinkingBLL As New MRDPatientLinkingBLL
