@@ -7,8 +7,8 @@ Namespace Cylaza.Mediware.CAS.Core
 
     Public Class GenFunction
 
-        'Runs the script in the browser when the page comes back.
-        Public Sub RunScript(ByVal page As Page, ByVal script As String, ByVal blnAddScriptTags As Boolean)
+        'Runs the script in the browser when the page comes back, whichever the flag.
+        Public Sub RunScript(ByVal page As Page, ByVal script As String, ByVal flag As Boolean)
             page.ClientScript.RegisterStartupScript(page.GetType(), script, script, True)
         End Sub
 
