@@ -1,6 +1,6 @@
 INSERT INTO patient (patientid, salutation, name, address1, address2, address3, address4, age, blockmsg) VALUES
 ('P1001', 'Mr.', 'Ravi Kumar', '12 Lake Road', 'Anna Nagar', 'Chennai', 'Tamil Nadu', '54', ''),
-('P1002', 'Mrs.', 'Lata Menon', '4 Hill Street', '', 'Kochi', 'Kerala', '61', 'Patient blocked: previous bill unpaid');
+('P1002', 'Mrs.', 'Lata Menon', '4 Hill Street', '', 'Kochi', 'Kerala', '61', 'Patient blocked: last month''s bill unpaid');
 
 INSERT INTO admission VALUES ('IP5001', 'P1001', '2026-12-01 09:30', 'Dr. S. Rao', 'W2-14', 'General Ward', 'INS77', 'N');
 

@@ -147,7 +147,7 @@ Partial Public Class IP_IpPackageBilling
                 blMessage = CheckLink.Rows(0)("DESCR").ToString
 
                 If blMessage <> "" Then
-                    _genFun.RunScript(Me, "ShowError('Warning() ','" + blMessage + "');", False)
+                    _genFun.RunScript(Me, "ShowError('Warning() ','" + HttpUtility.JavaScriptStringEncode(blMessage) + "');", False)
                     Me.txtPatientID.Value = ""
                     Me.txtPatientID.Focus()
                     ClearData()
@@ -422,6 +422,7 @@ Partial Public Class IP_IpPackageBilling
             End If
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFun.RunScript(Me, "ShowError('Warning','Failed to Save');", True)
         End Try
     End Sub
 

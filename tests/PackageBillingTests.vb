@@ -101,7 +101,7 @@ Public Class PackageBillingTests
     <Fact>
     Public Sub LoadPatientWarnsOfBlockedAndUnknownPatients()
         Dim blocked As String = LoadPatient("P1002")
-        Assert.Contains("ShowError('Warning() ','Patient blocked: previous bill unpaid');", blocked)
+        Assert.Contains("ShowError('Warning() ','Patient blocked: last month\u0027s bill unpaid');", blocked)
         Assert.DoesNotContain("Lata Menon", blocked)
         Dim unknown As String = LoadPatient("P9999")
         Assert.Contains("ShowError('Warning','No admission found for this patient ID')", unknown)
@@ -163,6 +163,7 @@ Public Class PackageBillingTests
         Dim details As String = ChoosePackage(LoadPatient("P1001"), "Knee Replacement", "btnGetDetails")
         Dim refused As String = PostBack(details, "btSave", "hidTotAmount", "99999999999999")
         Assert.Contains("ShowError('Warning','Failed to Save');", refused)
+        Assert.Contains("ShowError('Warning','Failed to Save');", PostBack(details, "btSave", "hidTotAmount", ""))
         Assert.True(Ticked(ItemRow(ChoosePackage(refused, "Knee Replacement", "btnGetDetails"), "X-Ray Knee")))
     End Sub
 
