@@ -139,7 +139,6 @@ Partial Public Class IP_IpPackageBilling
         Dim CheckLink As New DataTable
         Dim blMessage As String = ""
 
-        Dim _genFun As New GenFunction
         Try
             CheckLink = MRDPatientLinkingBLL.CheckPatientMessage(PatientNo)
 
@@ -159,7 +158,6 @@ Partial Public Class IP_IpPackageBilling
             End If
             Return True
         Catch ex As Exception
-            Dim objGenFun As New GenFunction
             _genFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
             Return False
         End Try
